@@ -30,7 +30,7 @@ Public Class ClientConnect
         While (True)
             Try
                 Dim b(ConSock.ReceiveBufferSize) As Byte
-                n.Read(b, 0, ConSock.ReceiveBufferSize)
+                If n.Read(b, 0, ConSock.ReceiveBufferSize) = 0 Then Exit While ' the other end closed
                 ' The shutdown marker may appear anywhere in the decoded buffer, and text is read
                 ' as UTF-16, so the server must send Unicode.
                 If InStr(1, Encoding.Unicode.GetString(b), "sysmess : svr shutdown") Then
