@@ -145,7 +145,6 @@ Partial Class Form1
         '
         'ListBox2
         '
-        Me.ListBox2.ItemHeight = 12
         Me.ListBox2.Location = New System.Drawing.Point(8, 120)
         Me.ListBox2.Name = "ListBox2"
         Me.ListBox2.Size = New System.Drawing.Size(356, 232)
