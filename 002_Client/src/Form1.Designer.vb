@@ -17,21 +17,6 @@ Partial Class Form1
     Friend WithEvents Button2 As System.Windows.Forms.Button
     Friend WithEvents Button3 As System.Windows.Forms.Button
 
-    Private components As System.ComponentModel.IContainer
-
-    'フォームがコンポーネントの一覧をクリーンアップするために dispose をオーバーライドします。
-    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
-        If disposing Then
-            If Not (components Is Nothing) Then
-                components.Dispose()
-            End If
-        End If
-        MyBase.Dispose(disposing)
-    End Sub
-
-    ' メモ: 以降のプロシージャは Windows フォーム デザイナで必要です。
-    ' Windows フォーム デザイナを使用して変更できます。  
-    ' コード エディタを使って変更しないでください。
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.ListBox2 = New System.Windows.Forms.ListBox()
