@@ -10,6 +10,7 @@ Module Helpers
 
     Function StartHost() As Form
         Dim h As Form = Nothing
+        Control.CheckForIllegalCrossThreadCalls = True
         Dim th As New Thread(Sub()
                                  Dim f As New Form
                                  If f.Handle <> IntPtr.Zero Then h = f ' Invoke needs the handle

@@ -32,6 +32,19 @@ Public Class ServerTests
     End Sub
 
     <Fact>
+    Sub ALeavingClientEndsItsThreadAndCutsNoOtherOff()
+        Dim a As TcpClient = Join(), b As TcpClient = Join()
+        Send(b, "sysmess : 127.0.0.1,9101,user2,")
+        Receive(a)
+        b.Close()
+        Assert.True(WaitFor(Function() Not Svr.ClientAccesses(1).ClientThread.IsAlive))
+        Send(a, "sysmess : 127.0.0.1,9100,user1,")
+        Assert.True(WaitFor(Function() UBound(Svr.cli_param) = 2))
+        Send(a, "sysmess : user")
+        Assert.Equal("sysmess : user127.0.0.1,9101,user2,127.0.0.1,9100,user1,", Receive(a))
+    End Sub
+
+    <Fact>
     Sub UserListNamesEveryRegisteredClientInOrder()
         Dim a As TcpClient = Join()
         Send(a, "sysmess : 127.0.0.1,9100,user1,")

@@ -52,7 +52,7 @@ Public Class Form1
 
             Id = ClientAccesses.Add(New ClientAccess(TcpCli, Me))
             ClientAccesses(Id).CAStart() '//計画通りだと唐突にフォームを超えてClass内のFunctionを
-            ListBox1.Items.Add("クライアントが接続しました")
+            Invoke(New Action(Sub() ListBox1.Items.Add("クライアントが接続しました")))
         Loop
     End Sub
 
@@ -110,7 +110,7 @@ Public Class ClientAccess
         Do
             Try
                 Dim ibyt(CliSock.ReceiveBufferSize) As Byte
-                nStream.Read(ibyt, 0, CliSock.ReceiveBufferSize)
+                If nStream.Read(ibyt, 0, CliSock.ReceiveBufferSize) = 0 Then Exit Do
                 If objForm.Continue = False Then
                     Exit Do
                 End If
@@ -126,22 +126,28 @@ Public Class ClientAccess
                         tmbyt = Encoding.Unicode.GetBytes(tmstr)
                         nStream.Write(tmbyt, 0, tmbyt.Length)
                     Else
-                        ReDim Preserve objForm.cli_param(UBound(objForm.cli_param) + 1)
-                        objForm.cli_param(UBound(objForm.cli_param)).cli_ip = _
-                            Mid(stbuf, 1, InStr(stbuf, ",") - 1)
-                        stbuf = Trim(Mid(stbuf, InStr(stbuf, ",") + 1))
-                        objForm.cli_param(UBound(objForm.cli_param)).cli_port = _
-                            Mid(stbuf, 1, InStr(stbuf, ",") - 1)
-                        stbuf = Trim(Mid(stbuf, InStr(stbuf, ",") + 1))
-                        objForm.cli_param(UBound(objForm.cli_param)).cli_user = _
-                            Mid(stbuf, 1, InStr(stbuf, ",") - 1)
-                        For ifor = 0 To objForm.ClientAccesses.Count - 2
-                            TMstream = objForm.ClientAccesses(ifor).CliSock.GetStream()
-                            stbuf = "sysmess : user"
-                            stbuf = stbuf & objForm.cli_param(UBound(objForm.cli_param)).cli_ip & "," & objForm.cli_param(UBound(objForm.cli_param)).cli_port & "," & objForm.cli_param(UBound(objForm.cli_param)).cli_user & ","
-                            tmbyt = Encoding.Unicode.GetBytes(stbuf)
-                            TMstream.Write(tmbyt, 0, tmbyt.Length)
-                        Next
+                        SyncLock objForm
+                            ReDim Preserve objForm.cli_param(UBound(objForm.cli_param) + 1)
+                            objForm.cli_param(UBound(objForm.cli_param)).cli_ip = _
+                                Mid(stbuf, 1, InStr(stbuf, ",") - 1)
+                            stbuf = Trim(Mid(stbuf, InStr(stbuf, ",") + 1))
+                            objForm.cli_param(UBound(objForm.cli_param)).cli_port = _
+                                Mid(stbuf, 1, InStr(stbuf, ",") - 1)
+                            stbuf = Trim(Mid(stbuf, InStr(stbuf, ",") + 1))
+                            objForm.cli_param(UBound(objForm.cli_param)).cli_user = _
+                                Mid(stbuf, 1, InStr(stbuf, ",") - 1)
+                            For ifor = 0 To objForm.ClientAccesses.Count - 1
+                                If objForm.ClientAccesses(ifor) Is Me Then Continue For
+                                Try
+                                    TMstream = objForm.ClientAccesses(ifor).CliSock.GetStream()
+                                    stbuf = "sysmess : user"
+                                    stbuf = stbuf & objForm.cli_param(UBound(objForm.cli_param)).cli_ip & "," & objForm.cli_param(UBound(objForm.cli_param)).cli_port & "," & objForm.cli_param(UBound(objForm.cli_param)).cli_user & ","
+                                    tmbyt = Encoding.Unicode.GetBytes(stbuf)
+                                    TMstream.Write(tmbyt, 0, tmbyt.Length)
+                                Catch
+                                End Try
+                            Next
+                        End SyncLock
                     End If
                 End If
             Catch
@@ -149,7 +155,7 @@ Public Class ClientAccess
             End Try
             System.Threading.Thread.Sleep(200) '以降のスレットをsleepさせる
         Loop
-        TMstream.Close()
+        nStream.Close()
     End Sub
 
 End Class
