@@ -37,10 +37,11 @@ Public Class ClientTests
 
     <Fact>
     Sub RegisteringListsTheClient()
-        StartClient("9100", "user1")
-        Dim c2 As Client.Form1 = StartClient("9101", "user2")
-        c2.Invoke(New MethodInvoker(AddressOf c2.Button2.PerformClick))
-        Assert.True(Shows(c2.ListBox2, "sysmess : user127.0.0.1,9100,user1,127.0.0.1,9101,user2,"))
+        Dim c1 As Client.Form1 = StartClient("9100", "user1")
+        StartClient("9101", "user2")
+        Assert.True(Shows(c1.ListBox2, "sysmess : user127.0.0.1,9101,user2,"))
+        c1.Invoke(New MethodInvoker(AddressOf c1.Button2.PerformClick))
+        Assert.True(Shows(c1.ListBox2, "sysmess : user127.0.0.1,9100,user1,127.0.0.1,9101,user2,"))
     End Sub
 
     <Fact>

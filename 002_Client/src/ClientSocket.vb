@@ -34,10 +34,10 @@ Public Class ClientConnect
                 ' The shutdown marker may appear anywhere in the decoded buffer, and text is read
                 ' as UTF-16, so the server must send Unicode.
                 If InStr(1, Encoding.Unicode.GetString(b), "sysmess : svr shutdown") Then
-                    objForm.ListBox2.Items.Add("サーバーから切断されました")
+                    objForm.Invoke(New Action(Sub() objForm.ListBox2.Items.Add("サーバーから切断されました")))
                     Exit While
                 Else
-                    objForm.ListBox2.Items.Add(Encoding.Unicode.GetString(b))
+                    objForm.Invoke(New Action(Sub() objForm.ListBox2.Items.Add(Encoding.Unicode.GetString(b))))
                 End If
             Catch
                 Exit While
@@ -73,7 +73,7 @@ Public Class ClientAccess
                 Dim WString As String
                 Dim i As Integer
 
-                nStream.Read(b, 0, CliSock.ReceiveBufferSize)
+                If nStream.Read(b, 0, CliSock.ReceiveBufferSize) = 0 Then Exit While
 
                 ' Checked only after a read returns, so a cleared Continue takes effect when the
                 ' next message arrives.
