@@ -105,7 +105,6 @@ Public Class ClientAccess
 
 
         nStream = CliSock.GetStream()
-        Dim TMstream As NetworkStream = nStream
 
         Do
             Try
@@ -139,11 +138,10 @@ Public Class ClientAccess
                             For ifor = 0 To objForm.ClientAccesses.Count - 1
                                 If objForm.ClientAccesses(ifor) Is Me Then Continue For
                                 Try
-                                    TMstream = objForm.ClientAccesses(ifor).CliSock.GetStream()
                                     stbuf = "sysmess : user"
                                     stbuf = stbuf & objForm.cli_param(UBound(objForm.cli_param)).cli_ip & "," & objForm.cli_param(UBound(objForm.cli_param)).cli_port & "," & objForm.cli_param(UBound(objForm.cli_param)).cli_user & ","
                                     tmbyt = Encoding.Unicode.GetBytes(stbuf)
-                                    TMstream.Write(tmbyt, 0, tmbyt.Length)
+                                    objForm.ClientAccesses(ifor).CliSock.GetStream().Write(tmbyt, 0, tmbyt.Length)
                                 Catch
                                 End Try
                             Next
